@@ -258,7 +258,7 @@ Public Class clsConsole
                                         Case 2
                                             RaiseEvent DataEvent("2ndPeriodStarted_LORDARIOSoccer")
                                         Case 3
-                                            RaiseEvent DataEvent("3rderiodStarted_LORDARIOSoccer")
+                                            RaiseEvent DataEvent("3rdPeriodStarted_LORDARIOSoccer")
                                         Case 4
                                             RaiseEvent DataEvent("4thPeriodStarted_LORDARIOSoccer")
                                         Case 5

@@ -77,6 +77,22 @@ Public Class clsConsoleTests
     End Sub
 
     <Fact>
+    Public Sub Periods_RaiseOddEvenThenTheNumberedEvent()
+        ' The first period after "#" raises nothing
+        Feed("{'period':1}")
+        Assert.Empty(myEvents)
+
+        Feed("{'period':2}{'period':3}")
+        Assert.Equal({"EvenPeriod_LORDARIOSoccer", "2ndPeriodStarted_LORDARIOSoccer",
+                      "OddPeriod_LORDARIOSoccer", "3rdPeriodStarted_LORDARIOSoccer"}, myEvents)
+
+        ' Above 9 only the odd/even event is raised
+        myEvents.Clear()
+        Feed("{'period':10}")
+        Assert.Equal({"EvenPeriod_LORDARIOSoccer"}, myEvents)
+    End Sub
+
+    <Fact>
     Public Sub HornAndClock_RaiseOnTheirTransitions()
         ' The first values after "#" raise nothing
         Feed("{'horn':1,'time_flag':'ON'}")

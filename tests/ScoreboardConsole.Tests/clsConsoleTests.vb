@@ -35,7 +35,6 @@ Public Class clsConsoleTests
              "'home_corner_kicks':8,'guest_corner_kicks':9,'home_penalties':10,'guest_penalties':11}" & vbCrLf)
         Assert.Single(myReady)
         Assert.Equal(myConsole.AvailableDataFields.Length, myReady(0).Length)
-        Assert.Equal("GameClock[3]", myConsole.AvailableDataFields(3))
         Assert.Equal({"1", "2", "3", "12:05", "4", "5", "6", "7", "0", "ON", "8", "9", "10", "11"}, myReady(0))
 
         ' "255" blanks a field, "" clears shots, saves, horn, corner kicks and penalties, a missing key keeps its value

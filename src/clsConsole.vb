@@ -184,7 +184,7 @@ Public Class clsConsole
         End If
     End Function
     Private Sub ParsePacket(b() As Byte)
-        Dim bSuccess As Boolean = False
+        Dim bParseFailed As Boolean = False
         ' ASCII decoding turns every byte above 127 into '?', so non-ASCII text in a value does
         ' not survive.
         Dim sPacketString As String = Encoding.ASCII.GetString(b)
@@ -195,14 +195,14 @@ Public Class clsConsole
         Try
             myJSONData = JsonConvert.DeserializeObject(Of clsConsole.myJSONClass)(sPacketString)
         Catch ex As Exception
-            ' bSuccess is set when deserialization throws. The packet is then ignored and
-            ' Data_Fields keeps its previous values.
-            bSuccess = True
+            ' A packet that does not deserialize is ignored, and Data_Fields keeps its previous
+            ' values.
+            bParseFailed = True
             Dim errMsg As String
             errMsg = ex.Message
         End Try
 
-        If Not bSuccess Then
+        If Not bParseFailed Then
 
             If myJSONData IsNot Nothing Then
 
@@ -890,7 +890,7 @@ Public Class clsConsole
         End If
         myJSONData = Nothing
         sPacketString = Nothing
-        bSuccess = Nothing
+        bParseFailed = Nothing
 
     End Sub
 

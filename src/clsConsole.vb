@@ -198,8 +198,6 @@ Public Class clsConsole
             ' A packet that does not deserialize is ignored, and Data_Fields keeps its previous
             ' values.
             bParseFailed = True
-            Dim errMsg As String
-            errMsg = ex.Message
         End Try
 
         If Not bParseFailed Then
@@ -207,7 +205,6 @@ Public Class clsConsole
             If myJSONData IsNot Nothing Then
 
                 Dim bFlag As Boolean = False
-                Dim bFlag2 As Boolean
                 Dim bFlag3 As Boolean = False
                 Dim bDataChanged As Boolean = False
 
@@ -348,8 +345,6 @@ Public Class clsConsole
 
                                     Catch ex As Exception
                                         'Conversion error!
-                                        Dim ErrMsg As String
-                                        ErrMsg = ex.Message
                                     End Try
                                     ' Both values stay -1 if CInt throws, for example on a number
                                     ' too large for Integer, and that suppresses the event.
@@ -411,8 +406,6 @@ Public Class clsConsole
 
                                     Catch ex As Exception
                                         'Conversion error!
-                                        Dim ErrMsg As String
-                                        ErrMsg = ex.Message
                                     End Try
                                     If NewScore > -1 And OldScore > -1 Then     'NOW compare and fire events if score changes
                                         ' Same rule as the home score: only a rise of exactly one

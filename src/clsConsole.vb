@@ -310,7 +310,7 @@ Public Class clsConsole
 
 
                 '2. Home Score Data Decoding
-                bFlag = False : bFlag3 = False : bFlag3 = False : bFlag = False
+                bFlag = False : bFlag3 = False
                 If myJSONData.home_score IsNot Nothing Then
                     ' Same handling as the period: an empty value is ignored, and "255" is stored
                     ' as "" without raising a goal.
@@ -431,7 +431,7 @@ Public Class clsConsole
 
 
                 '4. Game Clock Data Decoding
-                bFlag = False : bFlag3 = False : bFlag3 = False : bFlag = False
+                bFlag = False : bFlag3 = False
                 ' The clock is rebuilt from this packet alone. A missing minutes, seconds or
                 ' tenths key counts as blank, not as the previous value.
                 Dim sMinutes As String = "" : Dim sSeconds As String = "" : Dim sTenths As String = ""
@@ -513,7 +513,7 @@ Public Class clsConsole
 
 
                 '5. Home Shots Data Decoding
-                bFlag = False : bFlag3 = False : bFlag3 = False : bFlag = False
+                bFlag = False : bFlag3 = False
 
                 If myJSONData.home_shots IsNot Nothing Then
                     If myJSONData.home_shots.Trim.ToUpper <> "" Then
@@ -549,7 +549,7 @@ Public Class clsConsole
                 End If
 
                 '6. guest Shots Data Decoding
-                bFlag = False : bFlag3 = False : bFlag3 = False : bFlag = False
+                bFlag = False : bFlag3 = False
 
                 If myJSONData.guest_shots IsNot Nothing Then
                     If myJSONData.guest_shots.Trim.ToUpper <> "" Then
@@ -583,7 +583,7 @@ Public Class clsConsole
 
 
                 '7. home saves Data Decoding
-                bFlag = False : bFlag3 = False : bFlag3 = False : bFlag = False
+                bFlag = False : bFlag3 = False
 
                 If myJSONData.home_saves IsNot Nothing Then
                     If myJSONData.home_saves.Trim.ToUpper <> "" Then
@@ -616,7 +616,7 @@ Public Class clsConsole
                 End If
 
                 '8. guest saves Data Decoding
-                bFlag = False : bFlag3 = False : bFlag3 = False : bFlag = False
+                bFlag = False : bFlag3 = False
 
                 If myJSONData.guest_saves IsNot Nothing Then
                     If myJSONData.guest_saves.Trim.ToUpper <> "" Then
@@ -650,7 +650,7 @@ Public Class clsConsole
 
 
                 '9. horn Data Decoding
-                bFlag = False : bFlag3 = False : bFlag3 = False : bFlag = False
+                bFlag = False : bFlag3 = False
 
                 If myJSONData.horn IsNot Nothing Then
                     If myJSONData.horn.Trim.ToUpper <> "" Then
@@ -690,7 +690,7 @@ Public Class clsConsole
                 End If
 
                 '11. time_flag Data Decoding
-                bFlag = False : bFlag3 = False : bFlag3 = False : bFlag = False
+                bFlag = False : bFlag3 = False
 
                 If myJSONData.time_flag IsNot Nothing Then
                     If myJSONData.time_flag.Trim.ToUpper <> "" Then
@@ -735,7 +735,7 @@ Public Class clsConsole
                 End If
 
                 '12. home_corner_kicks Data Decoding
-                bFlag = False : bFlag3 = False : bFlag3 = False : bFlag = False
+                bFlag = False : bFlag3 = False
 
                 If myJSONData.home_corner_kicks IsNot Nothing Then
                     If myJSONData.home_corner_kicks.Trim.ToUpper <> "" Then
@@ -769,7 +769,7 @@ Public Class clsConsole
 
 
                 '13. guest_corner_kicks Data Decoding
-                bFlag = False : bFlag3 = False : bFlag3 = False : bFlag = False
+                bFlag = False : bFlag3 = False
 
                 If myJSONData.guest_corner_kicks IsNot Nothing Then
                     If myJSONData.guest_corner_kicks.Trim.ToUpper <> "" Then
@@ -802,7 +802,7 @@ Public Class clsConsole
                 End If
 
                 '14. home_penalties Data Decoding
-                bFlag = False : bFlag3 = False : bFlag3 = False : bFlag = False
+                bFlag = False : bFlag3 = False
 
                 If myJSONData.home_penalties IsNot Nothing Then
                     If myJSONData.home_penalties.Trim.ToUpper <> "" Then
@@ -836,7 +836,7 @@ Public Class clsConsole
 
 
                 '15. guest_penalties Data Decoding
-                bFlag = False : bFlag3 = False : bFlag3 = False : bFlag = False
+                bFlag = False : bFlag3 = False
 
                 If myJSONData.guest_penalties IsNot Nothing Then
                     If myJSONData.guest_penalties.Trim.ToUpper <> "" Then

@@ -60,8 +60,8 @@ Public Class clsConsole
     End Class
 
     Enum SerialPortInfo
-        _Baud = &H2580             'Default is 9600
-        _DataBits = &H8            'Default is 8
+        _Baud = 9600               'Default is 9600
+        _DataBits = 8              'Default is 8
         _Parity = 0                'Default is None
         _StopBit = 1               'Default is one stop bit
         _FlowCntrl = 0             'Default is none
